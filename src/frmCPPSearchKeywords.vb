@@ -1385,7 +1385,7 @@ Public Class frmCPPSearchKeywords
                         strREC_NEW = strREC      '/* //が始めになかった場合
                     Else
                         'intPNT～末尾までtmp_newに追加して終了
-                        strREC_NEW &= strREC.Substring(intPNT - 1, strREC.Length - intPNT)
+                        strREC_NEW &= strREC.Substring(intPNT - 1, strREC.Length - intPNT + 1)
                     End If
                     Exit Do
                 ElseIf intPNT1 < intPNT AndAlso intPNT_C >= intPNT Then
