@@ -883,9 +883,11 @@ Public Class frmCPPSearchKeywords
                 ReDim Preserve g_tblKeyword(intCNT2n)
                 ReDim Preserve tblKeyword(intCNT2n)
                 tblKeyword(intCNT2n) = strREC2
-                ' Search keywords are upper-cased when case is ignored; tblKeyword keeps the typed
-                ' text for the footer display.
-                If g_blnCase = False Then
+                ' Plain search keywords are upper-cased when case is ignored; a regular expression
+                ' ignores case through RegexOptions.IgnoreCase and keeps its text, since
+                ' upper-casing turns escapes such as \d into their opposites. tblKeyword keeps the
+                ' typed text for the footer display.
+                If g_blnCase = False AndAlso g_blnRegex = False Then
                     g_tblKeyword(intCNT2n) = strREC2.ToUpper
                 Else
                     g_tblKeyword(intCNT2n) = strREC2
@@ -905,8 +907,8 @@ Public Class frmCPPSearchKeywords
                 intCnt3 = 0
                 Do While intCnt3 < intCNT
                     ' Duplicates are compared in search form, so "abc" and "ABC" clash only when
-                    ' case is ignored. Only the first duplicate is reported, and the check stops
-                    ' there.
+                    ' case is ignored in a plain search. Only the first duplicate is reported, and
+                    ' the check stops there.
                     If g_tblKeyword(intCnt3) = g_tblKeyword(intCNT) Then
                         Exit Do
                     End If
