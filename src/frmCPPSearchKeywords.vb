@@ -482,6 +482,15 @@ Public Class frmCPPSearchKeywords
         End If
     End Sub
 
+    Private Sub DGV_KEYWORDS_CellValueChanged(sender As Object, e As DataGridViewCellEventArgs) Handles DGV_KEYWORDS.CellValueChanged
+        ' Under Mono the grid begins an edit on a row added in code before its value is set, and
+        ' ending that edit writes its old text back even when nothing was typed. Refreshing an
+        ' unchanged edit keeps the value set by the paste or the dropped file.
+        If DGV_KEYWORDS.IsCurrentCellInEditMode AndAlso DGV_KEYWORDS.IsCurrentCellDirty = False Then
+            DGV_KEYWORDS.RefreshEdit()
+        End If
+    End Sub
+
     Private Sub DGV_Keywords_Leave(sender As Object, e As EventArgs) Handles DGV_KEYWORDS.Leave
         DGV_KEYWORDS.CurrentCell = Nothing
     End Sub
