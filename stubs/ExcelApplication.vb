@@ -181,12 +181,12 @@ End Class
 ''' A block of cells; row or column 0 stands for all rows or all columns.
 ''' </summary>
 Public Class ExcelRange
+    Inherits ExcelBordered
     Private ReadOnly m_objSheet As ExcelWorksheet
     Public ReadOnly Row As Integer
     Public ReadOnly Column As Integer
     Private ReadOnly m_intLastRow As Integer
     Private ReadOnly m_intLastCol As Integer
-    Private ReadOnly m_dicBorders As New Dictionary(Of Integer, ExcelFormat)
     Public ReadOnly Property Font As New ExcelFormat
     Public ReadOnly Property Interior As New ExcelFormat
     Public ReadOnly Property FormatConditions As New ExcelFormatConditions
@@ -225,15 +225,6 @@ Public Class ExcelRange
         End Set
     End Property
 
-    Public ReadOnly Property Borders(ByVal Index As Integer) As ExcelFormat
-        Get
-            If m_dicBorders.ContainsKey(Index) = False Then
-                m_dicBorders(Index) = New ExcelFormat
-            End If
-            Return m_dicBorders(Index)
-        End Get
-    End Property
-
     Public Sub AutoFilter()
     End Sub
 
@@ -242,6 +233,22 @@ Public Class ExcelRange
 
     Public Sub [Select]()
     End Sub
+End Class
+
+''' <summary>
+''' A range or format condition: each of its borders holds what it is given.
+''' </summary>
+Public MustInherit Class ExcelBordered
+    Private ReadOnly m_dicBorders As New Dictionary(Of Integer, ExcelFormat)
+
+    Public ReadOnly Property Borders(ByVal Index As Integer) As ExcelFormat
+        Get
+            If m_dicBorders.ContainsKey(Index) = False Then
+                m_dicBorders(Index) = New ExcelFormat
+            End If
+            Return m_dicBorders(Index)
+        End Get
+    End Property
 End Class
 
 ''' <summary>
@@ -280,18 +287,9 @@ Public Class ExcelFormatConditions
 End Class
 
 Public Class ExcelFormatCondition
-    Private ReadOnly m_dicBorders As New Dictionary(Of Integer, ExcelFormat)
+    Inherits ExcelBordered
     Public Property Type As Integer
     Public Property Formula1 As Object
-
-    Public ReadOnly Property Borders(ByVal Index As Integer) As ExcelFormat
-        Get
-            If m_dicBorders.ContainsKey(Index) = False Then
-                m_dicBorders(Index) = New ExcelFormat
-            End If
-            Return m_dicBorders(Index)
-        End Get
-    End Property
 End Class
 
 Public Class ExcelWindow
