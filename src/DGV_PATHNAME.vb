@@ -55,9 +55,7 @@ Public Class DGV_PATHNAME
     End Sub
 
     Private Sub DGV_PATHNAME_DragEnter(ByVal sender As Object, ByVal e As DragEventArgs) Handles Me.DragEnter
-        If e.Data.GetDataPresent(DataFormats.FileDrop) Then
-            e.Effect = DragDropEffects.Copy
-        End If
+        GP_AcceptFileDrop(e)
     End Sub
 
     Private Sub DGV_PATHNAME_DragDrop(ByVal sender As Object, ByVal e As DragEventArgs) Handles Me.DragDrop

@@ -59,9 +59,7 @@ Public Class TXT_PATHNAME
     End Function
 
     Private Sub TXT_PATHNAME_DragEnter(ByVal sender As Object, ByVal e As DragEventArgs) Handles Me.DragEnter
-        If e.Data.GetDataPresent(DataFormats.FileDrop) Then
-            e.Effect = DragDropEffects.Copy
-        End If
+        GP_AcceptFileDrop(e)
     End Sub
 
     Private Sub TXT_PATHNAME_DragDrop(ByVal sender As Object, ByVal e As DragEventArgs) Handles Me.DragDrop

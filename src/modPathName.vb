@@ -15,6 +15,15 @@ Friend Module modPathName
     End Function
 
     ''' <summary>
+    ''' Lets files dropped from a file manager in.
+    ''' </summary>
+    Friend Sub GP_AcceptFileDrop(ByVal e As DragEventArgs)
+        If e.Data.GetDataPresent(DataFormats.FileDrop) Then
+            e.Effect = DragDropEffects.Copy
+        End If
+    End Sub
+
+    ''' <summary>
     ''' The folders among the dropped files.
     ''' </summary>
     Friend Function FP_GetDroppedFolders(ByVal e As DragEventArgs) As String()
