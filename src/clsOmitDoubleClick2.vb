@@ -15,9 +15,10 @@ Public Class clsOmitDoubleClick2
     End Sub
 
     ''' <summary>
-    ''' True when the click is to be ignored; else notes its time and returns False.
+    ''' True when the click is to be ignored; else notes its time and returns False. The form
+    ''' always passes False, and the argument changes nothing here.
     ''' </summary>
-    Public Function CheckDoubleClick(ByVal blnNoCheck As Boolean) As Boolean
+    Public Function CheckDoubleClick(ByVal blnOption As Boolean) As Boolean
         Dim dtNow As DateTime = DateTime.Now
         If Me.Shown = False OrElse (dtNow - m_dtLastClick).TotalMilliseconds < SystemInformation.DoubleClickTime Then
             Return True

@@ -5,7 +5,9 @@ Public Module modExcel
 
     ''' <summary>
     ''' Gets Excel, a new instance or the one already running, and adds a new workbook to it. When
-    ''' Excel can't be had, an error message says so and False is returned.
+    ''' Excel can't be had, an error message says so and False is returned. The form always passes
+    ''' String.Empty, 0, False, True and True for the other arguments: no file, the message shown and
+    ''' a workbook added.
     ''' </summary>
     Public Function FP_GetWorkbook(ByVal objForm As Form, ByVal strFileName As String, _
                                    ByRef objExcel As Object, ByRef objWBK As Object, _
