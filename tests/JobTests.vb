@@ -137,7 +137,9 @@ Friend Module JobTests
         For Each enmAnswer In {DialogResult.No, DialogResult.Yes}
             Dim lstSeen As New List(Of String)
             OnTick = Sub()
-                         If g_swExcelDuringProc AndAlso lstSeen.Contains(Form.STS_STATUS.Text) = False Then lstSeen.Add(Form.STS_STATUS.Text)
+                         ' Esc once the scan has shown three folders.
+                         Dim strStatus As String = Form.STS_STATUS.Text
+                         If strStatus.EndsWith("処理中．．．．") AndAlso lstSeen.Contains(strStatus) = False Then lstSeen.Add(strStatus)
                          If lstSeen.Count = 3 Then
                              OnTick = Nothing
                              Answers.Enqueue(enmAnswer)
