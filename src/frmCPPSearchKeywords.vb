@@ -632,6 +632,7 @@ Public Class frmCPPSearchKeywords
                 'Excelシートに展開する配列テーブルの作成
                 g_swExcelDuringProc = True              'Excel処理実行中
                 g_swPrintCancel = False                 'キャンセルボタンクリックフラグOFF
+                g_strFatalErrMSG = String.Empty
                 GP_SetEnabled(False)                    '項目の入力規制
                 g_tblSouceRowMax = -1                   'テーブル初期化：シート１へ展開する行データ配列の最終サブスクリプト
                 ReDim g_tblSouceRow(g_tblSouceRowMax)   'テーブル初期化：シート１へ展開する行データ配列
