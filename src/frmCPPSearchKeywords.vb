@@ -344,6 +344,14 @@ Public Class frmCPPSearchKeywords
         '
     End Sub
 
+    Private Sub Form_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
+        ' Mono's DoEvents does not hand Esc to the CancelButton during a run, so the form, which
+        ' has the focus then, takes it here. On Windows the CancelButton takes Esc first.
+        If e.KeyCode = Keys.Escape AndAlso g_swExcelDuringProc = True Then
+            BTN_CANCEL.PerformClick()
+        End If
+    End Sub
+
     Private Sub BTN_PATHNAME_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BTN_PATHNAME.Click
         '
         If Me.g_blnEnabledODC = True Then
@@ -634,6 +642,9 @@ Public Class frmCPPSearchKeywords
                 g_swPrintCancel = False                 'キャンセルボタンクリックフラグOFF
                 g_strFatalErrMSG = String.Empty
                 GP_SetEnabled(False)                    '項目の入力規制
+                ' Mono hands the focus back to BTN_OK, disabled just now, and then no key reaches
+                ' the form; with the focus on the form, Esc reaches Form_KeyDown.
+                Me.Focus()
                 g_tblSouceRowMax = -1                   'テーブル初期化：シート１へ展開する行データ配列の最終サブスクリプト
                 ReDim g_tblSouceRow(g_tblSouceRowMax)   'テーブル初期化：シート１へ展開する行データ配列
                 g_tblSouceRow2Max = -1                  'テーブル初期化：シート２へ展開する行データ配列の最終サブスクリプト
@@ -1008,6 +1019,7 @@ Public Class frmCPPSearchKeywords
                 Else
                     ' Answering No clears the flag, and the scan continues where it stopped.
                     g_swPrintCancel = False
+                    Me.Focus()          'Mono gives the focus back to the disabled BTN_OK.
                     Application.DoEvents()
                 End If
             End If
