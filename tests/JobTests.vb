@@ -129,31 +129,36 @@ Friend Module JobTests
     End Sub
 
     Public Sub Job08_EscCancelsARunningSearch()
+        ' A run that fails first: its error must not come back on the cancel below.
+        Dim strBroken As String = MakeTree(New Dictionary(Of String, Object))
+        Diagnostics.Process.Start("ln", "-s missing " & strBroken & "a.cpp").WaitForExit()
+        Equal("", Search(strBroken, "foo"), "printed by a failed run")
+        Check(Messages.Last.EndsWith(strBroken & "a.cpp"), Messages.Last)
         Dim tblFile As New Dictionary(Of String, Object)
         For intIDX As Integer = 0 To 29
             tblFile.Add("s" & intIDX & "/a.cpp", "foo" & vbLf & String.Concat(Enumerable.Repeat("int x;" & vbLf, 3000)))
         Next
         Dim strRoot As String = MakeTree(tblFile)
-        For Each enmAnswer In {DialogResult.No, DialogResult.Yes}
-            Dim lstSeen As New List(Of String)
-            OnTick = Sub()
-                         ' Esc once the scan has shown three folders.
-                         Dim strStatus As String = Form.STS_STATUS.Text
-                         If strStatus.EndsWith("処理中．．．．") AndAlso lstSeen.Contains(strStatus) = False Then lstSeen.Add(strStatus)
-                         If lstSeen.Count = 3 Then
-                             OnTick = Nothing
-                             Answers.Enqueue(enmAnswer)
-                             Click(Form.BTN_CANCEL)
-                         End If
-                     End Sub
-            Dim intFound As Integer = Search(strRoot, "foo").Split(vbLf).Count(Function(s) s.EndsWith("a.cpp" & vbTab & "1"))
-            Check(Messages.Last.StartsWith("「処理中断」がクリックされました。"), Messages.Last)
-            If enmAnswer = DialogResult.No Then
-                Equal(30, intFound, "files found after No")
-            Else
-                Check(intFound > 0 AndAlso intFound < 30, "files found before Yes: " & intFound)
-            End If
-        Next
+        Dim lstSeen As New List(Of String)
+        Dim intSent As Integer = 0
+        OnTick = Sub()
+                     ' Esc as a real key, answered No once the scan has shown three folders, then
+                     ' Yes three folders later.
+                     Dim strStatus As String = Form.STS_STATUS.Text
+                     If strStatus.EndsWith("処理中．．．．") AndAlso lstSeen.Contains(strStatus) = False Then lstSeen.Add(strStatus)
+                     If lstSeen.Count = 3 * (intSent + 1) Then
+                         intSent += 1
+                         If intSent = 2 Then OnTick = Nothing
+                         Answers.Enqueue(If(intSent = 1, DialogResult.No, DialogResult.Yes))
+                         Threading.Thread.Sleep(SystemInformation.DoubleClickTime + 50)
+                         Diagnostics.Process.Start("xdotool", "mousemove --window " & Form.Handle.ToString & " 20 20 key Escape").WaitForExit()
+                     End If
+                 End Sub
+        Messages.Clear()
+        Dim intFound As Integer = Search(strRoot, "foo").Split(vbLf).Count(Function(s) s.EndsWith("a.cpp" & vbTab & "1"))
+        Equal(3, Messages.Count, "start, and a cancel confirmation for each Esc: " & String.Join(" / ", Messages))
+        Check(Messages.Skip(1).All(Function(s) s.StartsWith("「処理中断」がクリックされました。")), Messages.Last)
+        Check(intFound > 0 AndAlso intFound < 30, "files found before Yes: " & intFound)
         Check(Form.Visible, "window still open")
     End Sub
 
