@@ -658,15 +658,15 @@ Public Class frmCPPSearchKeywords
                 g_blnSearchRc = CHK_SEARCH_RC.Checked
                 ' A False result with no message (a cancel) falls through to the Excel output with
                 ' whatever rows were collected. With a message, rows collected before the failure
-                ' are still output.
+                ' are still output. With no hit collected, neither goes to Excel.
                 If FP_SubFolderProc(g_strRootPathName) = False Then
                     If g_strFatalErrMSG.Length <> 0 Then
                         Call MessageBox2.DialogShow(Me, g_strFatalErrMSG, "C++キーワード使用一覧作成", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1)
-                        If g_tblSouceRowMax < 0 Then
-                            GP_SetEnabled(True)
-                            STS_STATUS.Text = "タイトル、ルートフォルダ、キーワード等を指定して「処理開始」をクリックして下さい。"
-                            Exit Sub
-                        End If
+                    End If
+                    If g_tblSouceRowMax < 0 Then
+                        GP_SetEnabled(True)
+                        STS_STATUS.Text = "タイトル、ルートフォルダ、キーワード等を指定して「処理開始」をクリックして下さい。"
+                        Exit Sub
                     End If
                 Else
                     If g_tblSouceRowMax < 0 Then

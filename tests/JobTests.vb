@@ -140,26 +140,34 @@ Friend Module JobTests
         Next
         Dim strRoot As String = MakeTree(tblFile)
         Dim lstSeen As New List(Of String)
+        Dim tblAnswer() As DialogResult = {DialogResult.No, DialogResult.Yes}
         Dim intSent As Integer = 0
-        OnTick = Sub()
-                     ' Esc as a real key, answered No once the scan has shown three folders, then
-                     ' Yes three folders later.
-                     Dim strStatus As String = Form.STS_STATUS.Text
-                     If strStatus.EndsWith("処理中．．．．") AndAlso lstSeen.Contains(strStatus) = False Then lstSeen.Add(strStatus)
-                     If lstSeen.Count = 3 * (intSent + 1) Then
-                         intSent += 1
-                         If intSent = 2 Then OnTick = Nothing
-                         Answers.Enqueue(If(intSent = 1, DialogResult.No, DialogResult.Yes))
-                         Threading.Thread.Sleep(SystemInformation.DoubleClickTime + 50)
-                         Diagnostics.Process.Start("xdotool", "mousemove --window " & Form.Handle.ToString & " 20 20 key Escape").WaitForExit()
-                     End If
-                 End Sub
+        Dim objPressEsc As Action = Sub()
+                                        ' Esc as a real key, answered once the scan has shown three
+                                        ' folders, and again three folders after each answer.
+                                        Dim strStatus As String = Form.STS_STATUS.Text
+                                        If strStatus.EndsWith("処理中．．．．") AndAlso lstSeen.Contains(strStatus) = False Then lstSeen.Add(strStatus)
+                                        If lstSeen.Count = 3 * (intSent + 1) Then
+                                            Answers.Enqueue(tblAnswer(intSent))
+                                            intSent += 1
+                                            If intSent = tblAnswer.Length Then OnTick = Nothing
+                                            Threading.Thread.Sleep(SystemInformation.DoubleClickTime + 50)
+                                            Diagnostics.Process.Start("xdotool", "mousemove --window " & Form.Handle.ToString & " 20 20 key Escape").WaitForExit()
+                                        End If
+                                    End Sub
+        OnTick = objPressEsc
         Messages.Clear()
         Dim intFound As Integer = Search(strRoot, "foo").Split(vbLf).Count(Function(s) s.EndsWith("a.cpp" & vbTab & "1"))
         Equal(3, Messages.Count, "start, and a cancel confirmation for each Esc: " & String.Join(" / ", Messages))
         Check(Messages.Skip(1).All(Function(s) s.StartsWith("「処理中断」がクリックされました。")), Messages.Last)
         Check(intFound > 0 AndAlso intFound < 30, "files found before Yes: " & intFound)
         Check(Form.Visible, "window still open")
+        ' Cancelled before any hit: nothing goes to Excel.
+        lstSeen.Clear()
+        tblAnswer = {DialogResult.Yes}
+        intSent = 0
+        OnTick = objPressEsc
+        Equal("", Search(strRoot, "bar"), "printed after a cancel with no hit")
     End Sub
 
     Public Sub Job09_ClearKeywords()
