@@ -664,6 +664,7 @@ Public Class frmCPPSearchKeywords
                         Call MessageBox2.DialogShow(Me, g_strFatalErrMSG, "C++キーワード使用一覧作成", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1)
                     End If
                     If g_tblSouceRowMax < 0 Then
+                        g_swExcelDuringProc = False
                         GP_SetEnabled(True)
                         STS_STATUS.Text = "タイトル、ルートフォルダ、キーワード等を指定して「処理開始」をクリックして下さい。"
                         Exit Sub
@@ -672,6 +673,7 @@ Public Class frmCPPSearchKeywords
                     If g_tblSouceRowMax < 0 Then
                         strFatalErrMSG = "対象となるキーワードは１件もありません。"
                         Call MessageBox2.DialogShow(Me, strFatalErrMSG, "C++キーワード使用一覧作成", MessageBoxButtons.OK, MessageBoxIcon.Information, MessageBoxDefaultButton.Button1)
+                        g_swExcelDuringProc = False
                         GP_SetEnabled(True)
                         STS_STATUS.Text = "タイトル、ルートフォルダ、キーワード等を指定して「処理開始」をクリックして下さい。"
                         Exit Sub
@@ -689,6 +691,7 @@ Public Class frmCPPSearchKeywords
                 Refresh()
                 Application.DoEvents()
                 If FP_GetWorkbook(Me, String.Empty, objExcel, objWBK, 0, False, OPT_NEW_INSTANCE.Checked, True, True) = False Then
+                    g_swExcelDuringProc = False
                     GP_SetEnabled(True)
                     STS_STATUS.Text = "タイトル、ルートフォルダ、キーワード等を指定して「処理開始」をクリックして下さい。"
                     Exit Sub

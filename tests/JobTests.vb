@@ -113,6 +113,8 @@ Friend Module JobTests
         Equal("T,A", String.Join(",", Form.CBO_SYSTEM_TITLE.Items.Cast(Of String)), "title list")
         Equal("", Search(strRoot, "nothing"), "printed with no hit")
         Equal("対象となるキーワードは１件もありません。", Messages.Last, "message with no hit")
+        Click(Form.BTN_CANCEL)
+        Check(Form.IsDisposed, "Esc closes the window after a run with no hit")
     End Sub
 
     Public Sub Job07_ExistingExcelInstance()
@@ -126,6 +128,8 @@ Friend Module JobTests
         ExcelApplication.Running = Nothing
         Equal("", Search(strRoot, "foo"), "printed with no Excel")
         Check(Messages.Last.StartsWith("起動中のExcelがありません。"), Messages.Last)
+        Click(Form.BTN_CANCEL)
+        Check(Form.IsDisposed, "Esc closes the window after a run with no Excel")
     End Sub
 
     Public Sub Job08_EscCancelsARunningSearch()
@@ -162,12 +166,14 @@ Friend Module JobTests
         Check(Messages.Skip(1).All(Function(s) s.StartsWith("「処理中断」がクリックされました。")), Messages.Last)
         Check(intFound > 0 AndAlso intFound < 30, "files found before Yes: " & intFound)
         Check(Form.Visible, "window still open")
-        ' Cancelled before any hit: nothing goes to Excel.
+        ' Cancelled before any hit: nothing goes to Excel, and Esc then closes the window.
         lstSeen.Clear()
         tblAnswer = {DialogResult.Yes}
         intSent = 0
         OnTick = objPressEsc
         Equal("", Search(strRoot, "bar"), "printed after a cancel with no hit")
+        Click(Form.BTN_CANCEL)
+        Check(Form.IsDisposed, "Esc closes the window after a cancel with no hit")
     End Sub
 
     Public Sub Job09_ClearKeywords()
