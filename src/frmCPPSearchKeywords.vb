@@ -1119,12 +1119,15 @@ Public Class frmCPPSearchKeywords
         Dim stReadFile As IO.FileStream = New IO.FileStream(strFileName, IO.FileMode.Open, IO.FileAccess.Read)
         'データ取り込み
         Dim btArr As Byte()
-        ' CInt throws OverflowException for a file longer than Integer.MaxValue bytes. An empty
-        ' file gives ReDim btArr(-1), a zero-length array.
-        ReDim btArr(CInt(stReadFile.Length - 1))
-        stReadFile.Read(btArr, 0, btArr.Length)
-        '
-        stReadFile.Close()                                              'ファイルクローズ
+        Try
+            ' CInt throws OverflowException for a file longer than Integer.MaxValue bytes. An empty
+            ' file gives ReDim btArr(-1), a zero-length array.
+            ReDim btArr(CInt(stReadFile.Length - 1))
+            stReadFile.Read(btArr, 0, btArr.Length)
+            '
+        Finally
+            stReadFile.Close()                                              'ファイルクローズ
+        End Try
         ' Lines are split on Lf only, so each line of a CRLF file keeps its trailing Cr. A final
         ' newline leaves an empty last element, which is skipped as blank.
         Dim arINBUF As String() = FP_GetCode(btArr).GetString(btArr).Split(ControlChars.Lf)                    'ファイル内容を１行単位に配列セット
