@@ -201,8 +201,8 @@ Public Class frmCPPSearchKeywords
                 tblField = tblSystemInfo(intCNT).Split(ControlChars.Tab)
                 With g_tblSystem(intCNT)
                     .NO = intCNT + 1
-                    .SYS_NAME = tblField(0).ToString.Trim
-                    .ROOTPATH = tblField(1).ToString.Trim
+                    .SYS_NAME = tblField(0).Trim
+                    .ROOTPATH = tblField(1).Trim
                     ' Fields from index 2 on are excluded folders. A record with only a name and a
                     ' root gets a single "" entry, so OMITPATH is never Nothing for loaded
                     ' entries.
@@ -211,7 +211,7 @@ Public Class frmCPPSearchKeywords
                         intCNT2 = 2
                         intCNT3 = 0
                         Do While intCNT2 <= tblField.GetUpperBound(0)
-                            .OMITPATH(intCNT3) = tblField(intCNT2).ToString.Trim
+                            .OMITPATH(intCNT3) = tblField(intCNT2).Trim
                             intCNT2 += 1
                             intCNT3 += 1
                         Loop
@@ -589,7 +589,7 @@ Public Class frmCPPSearchKeywords
                                 If g_tblSystemMAX >= 0 Then
                                     .SelectedIndex = 0
                                 Else
-                                    .SelectedIndex = CShort(-1)
+                                    .SelectedIndex = -1
                                     .Text = String.Empty
                                     CCN_TXT_PATHNAME.PathName = String.Empty
                                     CCN_DGV_PATHNAME.ClearList()
@@ -865,7 +865,7 @@ Public Class frmCPPSearchKeywords
         Dim strErrMSG As String = String.Empty        'エラーMSG
         '
         'システムタイトルの存在チェック
-        g_strSystemTitle = String.Empty & CBO_SYSTEM_TITLE.Text.ToString.Trim
+        g_strSystemTitle = String.Empty & CBO_SYSTEM_TITLE.Text.Trim
         If g_strSystemTitle.Length = 0 Then
             Call GP_AppendMessage(strErrMSG, "「システムタイトル」が入力されていません。")
         End If
@@ -923,7 +923,7 @@ Public Class frmCPPSearchKeywords
         If intCNT2n < 0 Then
             Call GP_AppendMessage(strErrMSG, "「検索キーワード」が指定されていません。")
         Else
-            g_strDispKeyword = tblKeyword(0).ToString
+            g_strDispKeyword = tblKeyword(0)
             intCNT = 1
             Const bytConcatNext As Byte = 128         '連結キーワードVBAテーブル用の制限オーバーを避ける
             Dim intCnt3 As Integer
@@ -1266,7 +1266,7 @@ Public Class frmCPPSearchKeywords
                 End If
                 '判定
                 Dim swSRCH_KEYWORD_RECORD As Boolean = False    '判定結果
-                Dim intNEXT_IDX As String = 0                   '0～Keywordsカウントアップ
+                Dim intNEXT_IDX As Integer = 0                  '0～Keywordsカウントアップ
                 '
                 If g_blnRegex = False Then                      '正規表現を使わない時
                     If g_blnCase = True Then                '大文字小文字を区別する時
