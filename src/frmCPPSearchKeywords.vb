@@ -242,10 +242,9 @@ Public Class frmCPPSearchKeywords
         End With
         '
         ''ステータス文字列長が見える文字数
-        Dim intStatusStrip1Width As Integer = StatusStrip1.Width
         Dim tmpTextBox As New TextBox
         tmpTextBox.Font = STS_STATUS.Font
-        tmpTextBox.Width = intStatusStrip1Width
+        tmpTextBox.Width = StatusStrip1.Width
         ' Characters that fit across the status strip, less 16. FP_SubFolderProc shortens the path
         ' it shows to this length.
         g_intStatusLength = FP_GetLengthShowable(tmpTextBox) - 16
@@ -649,7 +648,6 @@ Public Class frmCPPSearchKeywords
                 ReDim g_tblSouceRow(g_tblSouceRowMax)   'テーブル初期化：シート１へ展開する行データ配列
                 g_tblSouceRow2Max = -1                  'テーブル初期化：シート２へ展開する行データ配列の最終サブスクリプト
                 ReDim g_tblSouceRow2(g_tblSouceRow2Max) 'テーブル初期化：シート２へ展開する行データ配列
-                Dim strFatalErrMSG As String = String.Empty     '連続操作時のError
                 '
                 'サブフォルダ検索し、データのあった項目をテーブル群への格納
                 g_blnSearchCpp = CHK_SEARCH_CPP.Checked
@@ -671,8 +669,7 @@ Public Class frmCPPSearchKeywords
                     End If
                 Else
                     If g_tblSouceRowMax < 0 Then
-                        strFatalErrMSG = "対象となるキーワードは１件もありません。"
-                        Call MessageBox2.DialogShow(Me, strFatalErrMSG, "C++キーワード使用一覧作成", MessageBoxButtons.OK, MessageBoxIcon.Information, MessageBoxDefaultButton.Button1)
+                        Call MessageBox2.DialogShow(Me, "対象となるキーワードは１件もありません。", "C++キーワード使用一覧作成", MessageBoxButtons.OK, MessageBoxIcon.Information, MessageBoxDefaultButton.Button1)
                         g_swExcelDuringProc = False
                         GP_SetEnabled(True)
                         STS_STATUS.Text = "タイトル、ルートフォルダ、キーワード等を指定して「処理開始」をクリックして下さい。"
@@ -897,11 +894,10 @@ Public Class frmCPPSearchKeywords
         Dim tblKeyword(intCNT2n) As String
         ReDim g_tblKeyword(intCNT2n)
         Dim strREC2 As String
-        Dim tmDGV_KEYWEORDS As DataGridView = DGV_KEYWORDS
-        Do While intCNT < tmDGV_KEYWEORDS.Rows.Count
+        Do While intCNT < DGV_KEYWORDS.Rows.Count
             ' Concatenating with String.Empty turns a Nothing cell value into "". Empty rows,
             ' including the new-row placeholder, are skipped.
-            strREC2 = (String.Empty & tmDGV_KEYWEORDS.Rows(intCNT).Cells(0).Value).ToString
+            strREC2 = String.Empty & DGV_KEYWORDS.Rows(intCNT).Cells(0).Value
             If strREC2.Length > 0 Then
                 intCNT2n += 1
                 ReDim Preserve g_tblKeyword(intCNT2n)
@@ -1027,24 +1023,16 @@ Public Class frmCPPSearchKeywords
                 End If
             End If
             '
-            Dim strPRC As String = String.Empty
             Dim strREC As String = String.Empty
-            Dim strREC2 As String                           'サブフォルダ追加のため
-            Dim strSubfolderName As String                  'サブフォルダ名
-            Dim intPOS As Integer
             Try
                 Dim arDirSubs As String() = IO.Directory.GetDirectories(strPathName)
                 Dim intCNT As Integer = 0
                 Do While intCNT < arDirSubs.Length
                     '
-                    strREC2 = arDirSubs(intCNT)
-                    strREC = strREC2
-                    'サブフォルダ名を取得
-                    intPOS = InStrRev(strREC2, g_cnsYen)
-                    strSubfolderName = strREC2.Substring(intPOS)
+                    strREC = arDirSubs(intCNT)
                     ' Subfolders are passed with a trailing separator; the exclusion match and the
                     ' relative path above rely on it.
-                    If FP_SubFolderProc(FP_GET_PathWithYenSign(strREC2)) = False Then  '再帰実行(エラーはFalseで戻る)
+                    If FP_SubFolderProc(FP_GET_PathWithYenSign(strREC)) = False Then  '再帰実行(エラーはFalseで戻る)
                         Exit Function   'No-Good
                     End If
                     '
