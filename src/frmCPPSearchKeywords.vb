@@ -707,11 +707,11 @@ Public Class frmCPPSearchKeywords
                 Dim intTblOFSMax As Integer = g_intExcelRowCount - 2
                 Dim intTblOFS As Integer = g_tblSouceRowMax
                 If intTblOFS > intTblOFSMax Then intTblOFS = intTblOFSMax
-                Dim tmp2DimSheet1(intTblOFS, 4) As Object 'シート１へ展開する２次元Object配列
+                Dim tmp2DimSheet1(intTblOFS, g_cnsFldCnt) As Object 'シート１へ展開する２次元Object配列
                 Dim intRow As Integer = 0
                 Dim intCol As Integer
                 Do While intRow <= intTblOFS
-                    For intCol = 0 To 4
+                    For intCol = 0 To g_cnsFldCnt
                         tmp2DimSheet1(intRow, intCol) = g_tblSouceRow(intRow)(intCol)
                     Next
                     intRow += 1
@@ -719,10 +719,10 @@ Public Class frmCPPSearchKeywords
                 Dim intTblOFS2Max As Integer = g_tblSouceRow2Max
                 ' The per-file count table is capped at the same row limit.
                 If intTblOFS2Max > intTblOFSMax Then intTblOFS2Max = intTblOFSMax
-                Dim tmp2DimSheet2(intTblOFS2Max, 2) As Object 'シート２へ展開する２次元Object配列
+                Dim tmp2DimSheet2(intTblOFS2Max, g_cnsFldCnt2) As Object 'シート２へ展開する２次元Object配列
                 intRow = 0
                 Do While intRow <= intTblOFS2Max
-                    For intCol = 0 To 2
+                    For intCol = 0 To g_cnsFldCnt2
                         tmp2DimSheet2(intRow, intCol) = g_tblSouceRow2(intRow)(intCol)
                     Next
                     intRow += 1
