@@ -54,10 +54,10 @@ Public Class frmCPPSearchKeywords
     '
     Private g_intStatusLength As Integer = 100
     '
-    Private g_tblSouceRow() As Object                   'シート１へ展開する行データ配列
-    Private g_tblSouceRowMax As Integer = -1            'シート１へ展開する行データ配列の最終サブスクリプト
-    Private g_tblSouceRow2() As Object                  'シート２へ展開する行データ配列
-    Private g_tblSouceRow2Max As Integer = -1           'シート２へ展開する行データ配列の最終サブスクリプト
+    Private g_tblSourceRow() As Object                  'シート１へ展開する行データ配列
+    Private g_tblSourceRowMax As Integer = -1           'シート１へ展開する行データ配列の最終サブスクリプト
+    Private g_tblSourceRow2() As Object                 'シート２へ展開する行データ配列
+    Private g_tblSourceRow2Max As Integer = -1          'シート２へ展開する行データ配列の最終サブスクリプト
     Private g_strProgramId As String                    'Sheet1へ出力するID（一時退避用）
     '
     Private g_cnsYen As String = System.IO.Path.DirectorySeparatorChar
@@ -644,10 +644,10 @@ Public Class frmCPPSearchKeywords
                 ' Mono hands the focus back to BTN_OK, disabled just now, and then no key reaches
                 ' the form; with the focus on the form, Esc reaches Form_KeyDown.
                 Me.Focus()
-                g_tblSouceRowMax = -1                   'テーブル初期化：シート１へ展開する行データ配列の最終サブスクリプト
-                ReDim g_tblSouceRow(g_tblSouceRowMax)   'テーブル初期化：シート１へ展開する行データ配列
-                g_tblSouceRow2Max = -1                  'テーブル初期化：シート２へ展開する行データ配列の最終サブスクリプト
-                ReDim g_tblSouceRow2(g_tblSouceRow2Max) 'テーブル初期化：シート２へ展開する行データ配列
+                g_tblSourceRowMax = -1                  'テーブル初期化：シート１へ展開する行データ配列の最終サブスクリプト
+                ReDim g_tblSourceRow(g_tblSourceRowMax)   'テーブル初期化：シート１へ展開する行データ配列
+                g_tblSourceRow2Max = -1                 'テーブル初期化：シート２へ展開する行データ配列の最終サブスクリプト
+                ReDim g_tblSourceRow2(g_tblSourceRow2Max) 'テーブル初期化：シート２へ展開する行データ配列
                 '
                 'サブフォルダ検索し、データのあった項目をテーブル群への格納
                 g_blnSearchCpp = CHK_SEARCH_CPP.Checked
@@ -661,14 +661,14 @@ Public Class frmCPPSearchKeywords
                     If g_strFatalErrMSG.Length <> 0 Then
                         Call MessageBox2.DialogShow(Me, g_strFatalErrMSG, "C++キーワード使用一覧作成", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1)
                     End If
-                    If g_tblSouceRowMax < 0 Then
+                    If g_tblSourceRowMax < 0 Then
                         g_swExcelDuringProc = False
                         GP_SetEnabled(True)
                         STS_STATUS.Text = "タイトル、ルートフォルダ、キーワード等を指定して「処理開始」をクリックして下さい。"
                         Exit Sub
                     End If
                 Else
-                    If g_tblSouceRowMax < 0 Then
+                    If g_tblSourceRowMax < 0 Then
                         Call MessageBox2.DialogShow(Me, "対象となるキーワードは１件もありません。", "C++キーワード使用一覧作成", MessageBoxButtons.OK, MessageBoxIcon.Information, MessageBoxDefaultButton.Button1)
                         g_swExcelDuringProc = False
                         GP_SetEnabled(True)
@@ -705,25 +705,25 @@ Public Class frmCPPSearchKeywords
                 ' 65,536 rows give indexes 0 to 65,534, written to rows 2 to 65,536. Extra hits
                 ' are left out and reported at the end.
                 Dim intTblOFSMax As Integer = g_intExcelRowCount - 2
-                Dim intTblOFS As Integer = g_tblSouceRowMax
+                Dim intTblOFS As Integer = g_tblSourceRowMax
                 If intTblOFS > intTblOFSMax Then intTblOFS = intTblOFSMax
                 Dim tmp2DimSheet1(intTblOFS, g_cnsFldCnt) As Object 'シート１へ展開する２次元Object配列
                 Dim intRow As Integer = 0
                 Dim intCol As Integer
                 Do While intRow <= intTblOFS
                     For intCol = 0 To g_cnsFldCnt
-                        tmp2DimSheet1(intRow, intCol) = g_tblSouceRow(intRow)(intCol)
+                        tmp2DimSheet1(intRow, intCol) = g_tblSourceRow(intRow)(intCol)
                     Next
                     intRow += 1
                 Loop
-                Dim intTblOFS2Max As Integer = g_tblSouceRow2Max
+                Dim intTblOFS2Max As Integer = g_tblSourceRow2Max
                 ' The per-file count table is capped at the same row limit.
                 If intTblOFS2Max > intTblOFSMax Then intTblOFS2Max = intTblOFSMax
                 Dim tmp2DimSheet2(intTblOFS2Max, g_cnsFldCnt2) As Object 'シート２へ展開する２次元Object配列
                 intRow = 0
                 Do While intRow <= intTblOFS2Max
                     For intCol = 0 To g_cnsFldCnt2
-                        tmp2DimSheet2(intRow, intCol) = g_tblSouceRow2(intRow)(intCol)
+                        tmp2DimSheet2(intRow, intCol) = g_tblSourceRow2(intRow)(intCol)
                     Next
                     intRow += 1
                 Loop
@@ -838,9 +838,9 @@ Public Class frmCPPSearchKeywords
                 ' Settings are written only in Form_FormClosed, and only when this flag is set.
                 g_swUpdate = True              'レジストリ更新キーフラグ
                 '
-                If intTblOFSMax < g_tblSouceRowMax Then    '想定件数MAX以上か
+                If intTblOFSMax < g_tblSourceRowMax Then    '想定件数MAX以上か
                     Call MessageBox2.DialogShow(Me, _
-                                                "実際の件数は、" & (g_tblSouceRowMax + 1).ToString & "件です。" & ControlChars.NewLine & _
+                                                "実際の件数は、" & (g_tblSourceRowMax + 1).ToString & "件です。" & ControlChars.NewLine & _
                                                 "※Excelの収容限度を超えました。", _
                                                 "C++キーワード使用一覧作成", MessageBoxButtons.OK, MessageBoxIcon.Information, MessageBoxDefaultButton.Button1)
                 End If
@@ -1129,11 +1129,11 @@ Public Class frmCPPSearchKeywords
         ' While this holds 9999999, intCNT > intAddCloseBraceLINENO stays false for any shorter
         ' file, so no function end can be taken before a header has been found.
         Dim intAddCloseBraceLINENO As Integer = 9999999                    '行No
-        Dim blnCommentBigin As Boolean = False                      '複数行コメント開始中か？
+        Dim blnCommentBegin As Boolean = False                      '複数行コメント開始中か？
         Dim blnBlankLine As Boolean                                'ブランク行と判断されたか
         Dim swOmitBLine As Boolean                                  '本行は無視するか
         Dim strTAG1 As String                                       '
-        Dim strDetale As String                                     'コメント削除加工後行String
+        Dim strDetail As String                                     'コメント削除加工後行String
         Dim strIFBUF As String = String.Empty
         Dim strBUF As String                                '現在の行
         Dim strOldBUF As String = String.Empty              '１つ前の行
@@ -1146,10 +1146,10 @@ Public Class frmCPPSearchKeywords
             '
             intLINENO = intCNT + 1                          'カレントファイル行(初期値=1)
             strBUF = arINBUF(intCNT)                        'カレントファイル内容
-            strDetale = String.Empty
+            strDetail = String.Empty
             strTAG1 = strBUF.Trim.ToUpper                   'カレントファイル内容をTrimして大文字にしたもの
             '行ごとコメント解説行は無視すデータ抽出は行わない
-            blnBlankLine = strTAG1.Length = 0 OrElse (blnCommentBigin = False AndAlso strTAG1.StartsWith("//"))
+            blnBlankLine = strTAG1.Length = 0 OrElse (blnCommentBegin = False AndAlso strTAG1.StartsWith("//"))
             'コメント行の処理をどうするかは後で判断する
             swOmitBLine = True
             'コメント無視かつ空行（削除後に全く無かった）行の時、キーワードカウントしない
@@ -1158,17 +1158,17 @@ Public Class frmCPPSearchKeywords
             ElseIf strTAG1.Length = 0 Then                  'コメント消し前の内容も空行なので、当然キーワードカウントの対象外
                 swOmitBLine = False
             Else                                            'コメント消し前の内容が空でなかった場合の処理
-                strDetale = FP_OmitComment(strBUF, blnCommentBigin)               '/**/、//を削除したものを取得
-                If g_blnOmitComment = True AndAlso strDetale.Length = 0 Then     '有効無効分け、strDetaleが空か
+                strDetail = FP_OmitComment(strBUF, blnCommentBegin)               '/**/、//を削除したものを取得
+                If g_blnOmitComment = True AndAlso strDetail.Length = 0 Then     '有効無効分け、strDetailが空か
                     swOmitBLine = False
                 End If
             End If
             '判定に影響ない空白を補完する
             If swOmitBLine = True Then
-                ' The padding keeps strDetale non-empty, so Substring(0, 1) below cannot fail when
+                ' The padding keeps strDetail non-empty, so Substring(0, 1) below cannot fail when
                 ' comment stripping left nothing. An example is a line lying wholly inside a block
                 ' comment while comments are not ignored.
-                strDetale &= Space(1)
+                strDetail &= Space(1)
                 '
                 '前後行を取って置く(One by One)
                 If intCNT < intINBUFMAX Then
@@ -1179,13 +1179,13 @@ Public Class frmCPPSearchKeywords
                 If blnBlankLine = False Then   'ブランク行でない時
                     '"function_part"の取得(記録)
                     '１文字目が空白、タブ、"{"以外の時に対する処理
-                    chrHead = strDetale.Substring(0, 1)
+                    chrHead = strDetail.Substring(0, 1)
                     ' A candidate header must start in column 1 with something other than a space,
                     ' tab or "{". Function detection therefore relies on body lines being
                     ' indented: any unindented line that passes the checks below replaces the
                     ' current name, even inside a body.
                     If chrHead <> Space(1) AndAlso chrHead <> vbTab AndAlso chrHead <> "{" Then
-                        intCNT2 = InStr(1, strDetale, "(", CompareMethod.Text)    'カッコ開き位置
+                        intCNT2 = InStr(1, strDetail, "(", CompareMethod.Text)    'カッコ開き位置
                         'カッコ開きまでの文字列を関数名とする
                         '　ex) LRESULT CALLBACK  MainWndProc(HWND hWnd, UINT message,
                         If intCNT2 > 1 Then    'カッコ開きが2文字目以降にある
@@ -1193,10 +1193,10 @@ Public Class frmCPPSearchKeywords
                             ' taken from the comment-stripped text. Example: "int CFoo::Run(int
                             ' n)" gives "int CFoo::Run". Detection always uses the stripped text,
                             ' even when comments are not ignored for matching.
-                            chrHead = strDetale.Substring(0, (intCNT2 - 1))
+                            chrHead = strDetail.Substring(0, (intCNT2 - 1))
                             ' A copy of the block-comment state is used so that the look-ahead
                             ' leaves the state of the main loop untouched.
-                            Dim swComment As Boolean = blnCommentBigin
+                            Dim swComment As Boolean = blnCommentBegin
                             ' Looks forward from the header line for a line with ")" past column 1
                             ' that either contains "{" or is followed by a raw line starting with
                             ' "{" in column 1. Lines with ")" that meet neither test are passed
@@ -1223,8 +1223,8 @@ Public Class frmCPPSearchKeywords
                     'functionあるとき、対象ファイルの末尾まで{}のレベルを追う
                     If strSRCH_KEYWORD_FunctionName.Length <> 0 Then
                         intIDX = 0
-                        Do While intIDX < strDetale.Length
-                            Select Case strDetale.Substring(intIDX, 1)
+                        Do While intIDX < strDetail.Length
+                            Select Case strDetail.Substring(intIDX, 1)
                                 Case "{"
                                     intNESTED_LEVEL += 1                    '開く
                                 Case "}"
@@ -1250,7 +1250,7 @@ Public Class frmCPPSearchKeywords
                 If g_blnOmitComment = False Then
                     ' With comments kept, matching uses the raw line, which still ends in Cr for
                     ' CRLF files. The stripped text was only needed for function detection.
-                    strDetale = strBUF & Space(1)     '空白を補う
+                    strDetail = strBUF & Space(1)     '空白を補う
                 End If
                 '判定
                 Dim swSRCH_KEYWORD_RECORD As Boolean = False    '判定結果
@@ -1258,7 +1258,7 @@ Public Class frmCPPSearchKeywords
                 '
                 If g_blnRegex = False Then                      '正規表現を使わない時
                     If g_blnCase = True Then                '大文字小文字を区別する時
-                        strIFBUF = strDetale                    'そのままの大文字小文字（Keywordも同じまま）で比較する
+                        strIFBUF = strDetail                    'そのままの大文字小文字（Keywordも同じまま）で比較する
                         '
                         '検索キーワードサーチ
                         Do While intNEXT_IDX <= g_tblKeyword.GetUpperBound(0)
@@ -1277,7 +1277,7 @@ Public Class frmCPPSearchKeywords
                     Else
                         ' Case-insensitive plain search works by upper-casing both sides; the
                         ' keywords were already upper-cased in FP_CheckForm.
-                        strIFBUF = strDetale.ToUpper            '大文字にしてから判定（Keywordも既に大文字にしてある）
+                        strIFBUF = strDetail.ToUpper            '大文字にしてから判定（Keywordも既に大文字にしてある）
                         '
                         '検索キーワードサーチ
                         Do While intNEXT_IDX <= g_tblKeyword.GetUpperBound(0)
@@ -1298,7 +1298,7 @@ Public Class frmCPPSearchKeywords
                             ' An invalid pattern makes Regex.IsMatch throw ArgumentException. It
                             ' propagates to the Try in FP_SubFolderProc, which records the message
                             ' and ends the whole scan.
-                            If Regex.IsMatch(strDetale, g_tblKeyword(intNEXT_IDX), RegexOptions.None) Then
+                            If Regex.IsMatch(strDetail, g_tblKeyword(intNEXT_IDX), RegexOptions.None) Then
                                 swSRCH_KEYWORD_RECORD = True
                                 Exit Do
                             End If
@@ -1307,7 +1307,7 @@ Public Class frmCPPSearchKeywords
                     Else
                         '大文字小文字を区別しない
                         Do While intNEXT_IDX <= g_tblKeyword.GetUpperBound(0)
-                            If Regex.IsMatch(strDetale, g_tblKeyword(intNEXT_IDX), RegexOptions.IgnoreCase) Then
+                            If Regex.IsMatch(strDetail, g_tblKeyword(intNEXT_IDX), RegexOptions.IgnoreCase) Then
                                 swSRCH_KEYWORD_RECORD = True
                                 Exit Do
                             End If
@@ -1331,12 +1331,12 @@ Public Class frmCPPSearchKeywords
                         If strOldBUF.Length <> 0 Then
                             strREC = strOldBUF & ControlChars.Lf
                         End If
-                        strREC &= strDetale
+                        strREC &= strDetail
                         If strNewBUF.Length <> 0 Then
                             strREC &= ControlChars.Lf & strNewBUF
                         End If
                     Else                   '対象行のみ抽出する
-                        strREC = strDetale
+                        strREC = strDetail
                     End If
                     '
                     If strREC.Length > g_cnsCellMaxChars Then
@@ -1344,11 +1344,11 @@ Public Class frmCPPSearchKeywords
                     Else
                         arField(4) = strREC
                     End If
-                    g_tblSouceRowMax += 1
-                    ReDim Preserve g_tblSouceRow(g_tblSouceRowMax)
+                    g_tblSourceRowMax += 1
+                    ReDim Preserve g_tblSourceRow(g_tblSourceRowMax)
                     ' arField is reused for every hit. Clone gives each stored row its own array,
                     ' so later assignments do not rewrite earlier rows.
-                    g_tblSouceRow(g_tblSouceRowMax) = arField.Clone
+                    g_tblSourceRow(g_tblSourceRowMax) = arField.Clone
                     '
                 End If
                 '
@@ -1363,16 +1363,16 @@ Public Class frmCPPSearchKeywords
         'テーブル２へ発見数をセット
         arField2(2) = intFoundCount
         ' A sheet 2 row is added for every scanned file, including files with no hits (count 0).
-        g_tblSouceRow2Max += 1
-        ReDim Preserve g_tblSouceRow2(g_tblSouceRow2Max)
-        g_tblSouceRow2(g_tblSouceRow2Max) = arField2.Clone
+        g_tblSourceRow2Max += 1
+        ReDim Preserve g_tblSourceRow2(g_tblSourceRow2Max)
+        g_tblSourceRow2(g_tblSourceRow2Max) = arField2.Clone
         '
         Return True     'OK
         '
     End Function
 
     Private Function FP_OmitComment(ByVal strREC As String, _
-                                    ByRef swCommentBigin As Boolean) As String
+                                    ByRef swCommentBegin As Boolean) As String
         'コメント削除し取得
         '
         Dim intPNT As Integer = 1       '文字列を走査する位置を格納するすうじ　初期値=開始位置
@@ -1382,12 +1382,12 @@ Public Class frmCPPSearchKeywords
         Dim strREC_NEW As String = String.Empty
         Do While intPNT <= strREC.Length
             '複数行コメント開始中か
-            If swCommentBigin = True Then
+            If swCommentBegin = True Then
                 '/*がなくて*/を探す/
                 intPNT2 = InStr(intPNT, strREC, "*/", CompareMethod.Text)
                 If intPNT2 >= intPNT Then         '*/が見つかった
                     intPNT = intPNT2 + 2
-                    swCommentBigin = False
+                    swCommentBegin = False
                 Else                                        '行終わりまで*/がなかった
                     'これ全退避対象
                     Exit Do
@@ -1414,14 +1414,14 @@ Public Class frmCPPSearchKeywords
                     '残りに/*があり、//がない
                     strREC_NEW &= strREC.Substring(intPNT - 1, intPNT1 - intPNT)
                     intPNT = intPNT1 + 2
-                    swCommentBigin = True
+                    swCommentBegin = True
                 ElseIf intPNT_C < intPNT1 Then
                     strREC_NEW &= strREC.Substring(intPNT - 1, intPNT_C - intPNT)
                     Exit Do
                 Else
                     strREC_NEW &= strREC.Substring(intPNT - 1, intPNT1 - intPNT)
                     intPNT = intPNT1 + 2
-                    swCommentBigin = True
+                    swCommentBegin = True
                 End If
 
             End If
@@ -1458,16 +1458,16 @@ Public Class frmCPPSearchKeywords
         objSH1 = objWBK.Worksheets(1)           'オーナーWorksheets : 変更により作り方は色々
         objSH2 = objWBK.Worksheets(2)           'オーナーWorksheets : 変更により作り方は色々
         'シートの書式（今回必要な部分だけ）をここで一度に決めてから、シート名を指定する
-        Dim intOldRefence As Integer
-        intOldRefence = objExcel.ReferenceStyle
+        Dim intOldReference As Integer
+        intOldReference = objExcel.ReferenceStyle
         ' The conditional-format formulas are written in R1C1 form ("RC1<>R[-1]C1"), so R1C1 must
         ' be active while they are added. The user's style is restored afterwards.
         objExcel.ReferenceStyle = -4150S        'Excel上での行数表記 = xlR1C1
         GP_SetUpSheet1(objExcel, objSH1)
         GP_SetUpSheet2(objExcel, objSH2)
         '
-        If objExcel.ReferenceStyle <> intOldRefence Then
-            objExcel.ReferenceStyle = intOldRefence
+        If objExcel.ReferenceStyle <> intOldReference Then
+            objExcel.ReferenceStyle = intOldReference
         End If
         '最後にシート１を選択しておく
         objSH1.Activate
