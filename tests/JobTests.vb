@@ -1,7 +1,7 @@
 Imports CPPSearchKeywords
 
 ''' <summary>
-''' One test a job of JOBS.md, through the form as the program joins it.
+''' One test a job of the program, through the form as the program joins it.
 ''' </summary>
 Friend Module JobTests
 
@@ -34,7 +34,7 @@ Friend Module JobTests
         Check(blnClosed, "Esc closes the window")
     End Sub
 
-    Public Sub Job01_StartRestoresWindowSetupsAndOptions()
+    Public Sub StartRestoresWindowSetupsAndOptions()
         Settings.FormLocation = New Point(50, 60)
         Settings.SystemInfo = "A" & vbTab & "/a/" & vbCrLf & "B" & vbTab & "/b/" & vbTab & "/b/x/"
         Settings.Regex = True
@@ -55,7 +55,7 @@ Friend Module JobTests
         Check(strStatus.Contains("「処理開始」をクリックして下さい。 (Ver"), strStatus)
     End Sub
 
-    Public Sub Job02_ChoosingASetupFillsItsFolders()
+    Public Sub ChoosingASetupFillsItsFolders()
         Settings.SystemInfo = "A" & vbTab & "/a/" & vbCrLf & "B" & vbTab & "/b/" & vbTab & "/b/x/" & vbTab & "/b/y/"
         OpenForm()
         Form.CBO_SYSTEM_TITLE.SelectedIndex = 1
@@ -63,7 +63,7 @@ Friend Module JobTests
         Equal("/b/x/,/b/y/", String.Join(",", Form.CCN_DGV_PATHNAME.PathName), "excluded")
     End Sub
 
-    Public Sub Job03_RootFolderFromDialogAndDrop()
+    Public Sub RootFolderFromDialogAndDrop()
         Dim strRoot As String = MakeTree(New Dictionary(Of String, Object) From {{"one/", Nothing}, {"two/", Nothing}})
         OpenForm()
         Answers.Enqueue(strRoot & "one")
@@ -74,7 +74,7 @@ Friend Module JobTests
         Equal(strRoot & "two/", Form.CCN_TXT_PATHNAME.Text, "dropped root")
     End Sub
 
-    Public Sub Job04_ExcludedFoldersFromDialogAndDrop()
+    Public Sub ExcludedFoldersFromDialogAndDrop()
         Dim strRoot As String = MakeTree(New Dictionary(Of String, Object) From {{"a/", Nothing}, {"b/", Nothing}, {"c/", Nothing}, {"d/", Nothing}})
         OpenForm()
         Answers.Enqueue(strRoot & "a")
@@ -85,7 +85,7 @@ Friend Module JobTests
         Equal(String.Join(",", {"a/", "b/", "c/", "d/"}.Select(Function(s) strRoot & s)), String.Join(",", Form.CCN_DGV_PATHNAME.PathName), "excluded")
     End Sub
 
-    Public Sub Job05_KeywordsPastedAndDropped()
+    Public Sub KeywordsPastedAndDropped()
         Dim strRoot As String = MakeTree(New Dictionary(Of String, Object) From {{"k.txt", "p" & vbLf & "q" & vbLf}})
         OpenForm()
         DropFiles(Form.DGV_KEYWORDS, strRoot & "k.txt")
@@ -98,7 +98,7 @@ Friend Module JobTests
         Equal("x,y,z,", Keywords(), "pasted, after leaving the grid")
     End Sub
 
-    Public Sub Job06_SearchWritesBothSheetsAndHeadsTheList()
+    Public Sub SearchWritesBothSheetsAndHeadsTheList()
         Settings.SystemInfo = "A" & vbTab & "/a/"
         Dim strRoot As String = MakeTree(New Dictionary(Of String, Object) From {
             {"a.cpp", "int CFoo::Run(int n)" & vbLf & "{" & vbLf & "    return foo(n);" & vbLf & "}" & vbLf},
@@ -117,7 +117,7 @@ Friend Module JobTests
         Check(Form.IsDisposed, "Esc closes the window after a run with no hit")
     End Sub
 
-    Public Sub Job07_ExistingExcelInstance()
+    Public Sub ExistingExcelInstance()
         Dim strRoot As String = MakeTree(New Dictionary(Of String, Object) From {{"a.cpp", "foo" & vbLf}})
         OpenForm()
         Search(strRoot, "foo")
@@ -132,7 +132,7 @@ Friend Module JobTests
         Check(Form.IsDisposed, "Esc closes the window after a run with no Excel")
     End Sub
 
-    Public Sub Job08_EscCancelsARunningSearch()
+    Public Sub EscCancelsARunningSearch()
         ' A run that fails first: its error must not come back on the cancel below.
         Dim strBroken As String = MakeTree(New Dictionary(Of String, Object))
         Diagnostics.Process.Start("ln", "-s missing " & strBroken & "a.cpp").WaitForExit()
@@ -176,7 +176,7 @@ Friend Module JobTests
         Check(Form.IsDisposed, "Esc closes the window after a cancel with no hit")
     End Sub
 
-    Public Sub Job09_ClearKeywords()
+    Public Sub ClearKeywords()
         OpenForm()
         SetKeywords("a", "b")
         Answers.Enqueue(DialogResult.No)
@@ -187,7 +187,7 @@ Friend Module JobTests
         Equal("", Keywords(), "after Yes")
     End Sub
 
-    Public Sub Job10_ClearExcludedFolders()
+    Public Sub ClearExcludedFolders()
         OpenForm()
         Form.CCN_DGV_PATHNAME.PathName = {"/r/a/", "/r/b/"}
         Answers.Enqueue(DialogResult.No)
@@ -198,7 +198,7 @@ Friend Module JobTests
         Equal(0, Form.CCN_DGV_PATHNAME.PathName.Length, "after Yes")
     End Sub
 
-    Public Sub Job11_DeleteSystemTitle()
+    Public Sub DeleteSystemTitle()
         Settings.SystemInfo = "A" & vbTab & "/a/" & vbCrLf & "B" & vbTab & "/b/"
         OpenForm()
         Answers.Enqueue(DialogResult.Yes)
@@ -208,7 +208,7 @@ Friend Module JobTests
         Equal("/b/", Form.CCN_TXT_PATHNAME.PathName, "root of the remaining setup")
     End Sub
 
-    Public Sub Job12_GuideOpensInTheAssociatedProgram()
+    Public Sub GuideOpensInTheAssociatedProgram()
         Dim strBin As String = MakeTree(New Dictionary(Of String, Object) From {{"xdg-open", "#!/bin/sh" & vbLf & "echo ""$1"" > ""$(dirname ""$0"")/opened""" & vbLf}})
         Diagnostics.Process.Start("chmod", "+x " & strBin & "xdg-open").WaitForExit()
         Dim strPath As String = Environment.GetEnvironmentVariable("PATH")
@@ -231,7 +231,7 @@ Friend Module JobTests
         End Try
     End Sub
 
-    Public Sub Job13_CloseSavesAndTheNextStartRestores()
+    Public Sub CloseSavesAndTheNextStartRestores()
         Dim strRoot As String = MakeTree(New Dictionary(Of String, Object) From {{"a.cpp", "foo" & vbLf}, {"x/", Nothing}})
         RunProgram(Sub(f)
                        f.CCN_DGV_PATHNAME.PathName = {strRoot & "x/"}
